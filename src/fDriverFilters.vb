@@ -71,6 +71,7 @@ Public Class fDriverFilters
         Dim CurrentControlSet, ClassKey, ClassesKey As RegistryKey
         Dim LowerFilters, UpperFilters As String()
         Dim DeviceName As String
+        Dim FilterValue As Object
         Dim Item As ListViewItem
         Dim SubKey As String
 
@@ -96,9 +97,12 @@ Public Class fDriverFilters
                 ' The class key's default value is its display name. Without one, the subkey name
                 ' is shown instead.
                 DeviceName = CStr(ClassKey.GetValue("", SubKey, RegistryValueOptions.DoNotExpandEnvironmentNames))
-                ' A missing value gives an empty array, so String.Join yields an empty cell.
-                LowerFilters = CType(ClassKey.GetValue("LowerFilters", New String() {}, RegistryValueOptions.DoNotExpandEnvironmentNames), String())
-                UpperFilters = CType(ClassKey.GetValue("UpperFilters", New String() {}, RegistryValueOptions.DoNotExpandEnvironmentNames), String())
+                ' A missing value gives an empty array, so String.Join yields an empty cell. A value stored
+                ' as a plain string instead of a multi-string is shown as it is.
+                FilterValue = ClassKey.GetValue("LowerFilters", New String() {}, RegistryValueOptions.DoNotExpandEnvironmentNames)
+                LowerFilters = If(TryCast(FilterValue, String()), New String() {CStr(FilterValue)})
+                FilterValue = ClassKey.GetValue("UpperFilters", New String() {}, RegistryValueOptions.DoNotExpandEnvironmentNames)
+                UpperFilters = If(TryCast(FilterValue, String()), New String() {CStr(FilterValue)})
                 Item = New ListViewItem(New String() {DeviceName, String.Join(" ", LowerFilters), String.Join(" ", UpperFilters)})
                 ' The form owns this key until the next selection change or FormClosed closes it.
                 Item.Tag = ClassKey

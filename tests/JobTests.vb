@@ -86,12 +86,14 @@ Public Class JobTests
     <Fact>
     Public Sub Job2_ShowsTheClassesOfTheChosenSetAndRefillsOnAnother()
         WriteControlSets()
+        ' A filter value may be a plain string instead of a multi-string.
+        Registry.LocalMachine.OpenSubKey("SYSTEM\ControlSet001\Control\Class\" & Keyboard, True).SetValue("LowerFilters", "i8042prt")
         Using Form As New fDriverFilters()
             Dim OldKeys As RegistryKey() = Filters(Form).Items.Cast(Of ListViewItem).Select(Function(Item) CType(Item.Tag, RegistryKey)).ToArray()
 
             Assert.Equal({"Disk drives|EhStorClass|PartMgr fvevol", SystemDevices & "||"}, Rows(Form).OrderBy(Function(Row) Row, StringComparer.Ordinal))
             ControlSets(Form).SelectedIndex = 1
-            Assert.Equal({"Keyboard||kbdclass"}, Rows(Form))
+            Assert.Equal({"Keyboard|i8042prt|kbdclass"}, Rows(Form))
             Array.ForEach(OldKeys, AddressOf AssertClosed)
         End Using
     End Sub
