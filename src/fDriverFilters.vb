@@ -10,26 +10,24 @@ Public Class fDriverFilters
         Dim ClassKey As RegistryKey
         Dim CurrentControlSet As RegistryKey
         Dim strControlSet As String
-        Dim StartupClassKey As RegistryKey
-        Dim strStartupControlSet As String
 
         InitializeComponent()
 
         SystemKey = Registry.LocalMachine.OpenSubKey("SYSTEM")
         If SystemKey IsNot Nothing Then
-            StartupClassKey = SystemKey.OpenSubKey("CurrentControlSet\Control\Class")
+            ClassKey = SystemKey.OpenSubKey("CurrentControlSet\Control\Class")
             ' A control set is listed only if it has Control\Class, so the handler's lookup
             ' normally succeeds.
-            If StartupClassKey IsNot Nothing Then
+            If ClassKey IsNot Nothing Then
                 CurrentControlSet = SystemKey.OpenSubKey("CurrentControlSet")
                 cbControlSet.Items.Add(CurrentControlSet)
-                StartupClassKey.Close()
+                ClassKey.Close()
             End If
-            For Each strStartupControlSet In SystemKey.GetSubKeyNames()
-                If strStartupControlSet.ToLower.StartsWith("controlset") Then
-                    ControlSetKey = SystemKey.OpenSubKey(strStartupControlSet + "\Control\Class")
+            For Each strControlSet In SystemKey.GetSubKeyNames()
+                If strControlSet.ToLower.StartsWith("controlset") Then
+                    ControlSetKey = SystemKey.OpenSubKey(strControlSet + "\Control\Class")
                     If ControlSetKey IsNot Nothing Then
-                        CurrentControlSet = SystemKey.OpenSubKey(strStartupControlSet)
+                        CurrentControlSet = SystemKey.OpenSubKey(strControlSet)
                         cbControlSet.Items.Add(CurrentControlSet)
                         ControlSetKey.Close()
                     End If
